@@ -16,11 +16,15 @@ Public Class TotalVehicleControlTests
         Parked = World.Vehicles(0)
     End Sub
 
-    ''' <summary>Presses the key, in the parked vehicle, and returns the lines it showed.</summary>
+    ''' <summary>Presses the key in the vehicle (on foot where it is Nothing) and returns the lines shown.</summary>
     Private Function PressIn(vehicle As Vehicle, key As Keys) As String()
         Character.CurrentVehicle = vehicle
         Shown.GetStringBuilder().Clear()
         Scripts.Single().Press(key)
+        Return ShownLines()
+    End Function
+
+    Private Function ShownLines() As String()
         Return Shown.ToString().Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
@@ -92,7 +96,7 @@ Public Class TotalVehicleControlTests
         Scripts.Single().Finish()
         Assert.Equal({"Explosion in 6 seconds!", "Explosion in 5 seconds!", "Explosion in 4 seconds!",
                       "Explosion in 3 seconds!", "Explosion in 2 seconds!", "Explosion in 1 second!"},
-                     Shown.ToString().Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
+                     ShownLines())
         Assert.Equal(0, Parked.Health)
     End Sub
 
